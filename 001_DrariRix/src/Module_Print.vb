@@ -933,11 +933,15 @@ Print_End:
                 B_Cnt = 0
             End If
         Next
-        If Wk_P_Cnt Mod 10 <> 0 Then
+        ' Sends the partial last batch, then starts a fresh buffer for the totals. When the item
+        ' count is a multiple of ten, that batch already went out inside the loop.
+        If Meisai_Cnt Mod 10 <> 0 Then
             bRet = Serial_WriteT(bs, B_Cnt)
             If bRet = False Then
                 Exit Function
             End If
+            ReDim bs(1024)
+            B_Cnt = 0
         End If
 
         '集計行作成
