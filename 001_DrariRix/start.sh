@@ -13,4 +13,7 @@ printer=$!
 trap 'kill $printer 2>/dev/null' EXIT
 sleep 2
 run=(env LD_PRELOAD="$PWD/ptyfix.so" MONO_IOMAP=all mono DrariRix.exe)
-if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else xvfb-run -a -s "-screen 0 800x600x24" "${run[@]}"; fi
+if [ -n "${DISPLAY:-}" ]; then "${run[@]}"; else
+  # no display: a virtual one, with a window manager that tells windows when they are (de)activated
+  xvfb-run -a -s "-screen 0 800x600x24" bash -c 'matchbox-window-manager -use_titlebar no & "$@"' run "${run[@]}"
+fi

@@ -6,18 +6,31 @@ Module CoreDll
         System.Threading.Thread.Sleep(dwMilliseconds)
     End Sub
 
-    ''' <summary>Handle of the control that has the focus, or IntPtr.Zero.</summary>
+    ''' <summary>
+    ''' Handle of the control that has the focus in the calling thread's windows, or IntPtr.Zero.
+    ''' On the handheld a window hears of its deactivation while its control still has the focus;
+    ''' under Mono the focus has already left, so while none of them has it, the control that holds
+    ''' it in the first of them is given.
+    ''' </summary>
     Public Function GetFocus() As IntPtr
+        Dim Held As Control = Nothing
         For Each f As Form In Application.OpenForms
-            Dim c As Control = f
-            Do While TypeOf c Is ContainerControl AndAlso CType(c, ContainerControl).ActiveControl IsNot Nothing
-                c = CType(c, ContainerControl).ActiveControl
-            Loop
-            If c IsNot f AndAlso c.Focused Then
-                Return c.Handle
+            If Not f.InvokeRequired Then
+                Dim c As Control = f
+                Do While TypeOf c Is ContainerControl AndAlso CType(c, ContainerControl).ActiveControl IsNot Nothing
+                    c = CType(c, ContainerControl).ActiveControl
+                Loop
+                If c IsNot f AndAlso c.Focused Then
+                    Return c.Handle
+                ElseIf c IsNot f AndAlso Held Is Nothing Then
+                    Held = c
+                End If
             End If
         Next
-        Return IntPtr.Zero
+        If Held Is Nothing Then
+            Return IntPtr.Zero
+        End If
+        Return Held.Handle
     End Function
 
     ''' <summary>Focuses the control with that handle; returns the handle that had the focus.</summary>

@@ -33,7 +33,7 @@ Public Class MsgBoxAnswerer
                         Texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
                     End SyncLock
                     Dim Buttons() As Button = CType(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
-                    Dim Press As Button = If(Buttons.FirstOrDefault(Function(b) b IsNot Nothing AndAlso b.DialogResult = Reply), Buttons(0))
+                    Dim Press As Button = If(Buttons.FirstOrDefault(Function(b) b IsNot Nothing AndAlso b.Text = Reply.ToString()), Buttons(0))
                     f.BeginInvoke(New MethodInvoker(AddressOf Press.PerformClick))
                 End If
             Next
