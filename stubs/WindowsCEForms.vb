@@ -1,6 +1,6 @@
 ' STAND-IN for the handheld's framework Microsoft.WindowsCE.Forms (MessageWindow, Message), which
 ' cannot be had here. The handheld's power button and battery sensor cannot be had either: while a
-' MessageWindow exists, key F11 stands for the power button (the device resuming) and key F12 for
+' MessageWindow exists, key F9 stands for the power button (the device resuming) and key F12 for
 ' the battery running low. Each is sent as WM_POWERBROADCAST to every MessageWindow after the key's
 ' own handling.
 Imports System.Threading
@@ -26,8 +26,8 @@ Namespace Global.Microsoft.WindowsCE.Forms
     Public Class MessageWindow
         Implements IDisposable
 
-        Public Const PowerKey As Keys = Keys.F11
-        Public Const BatteryLowKey As Keys = Keys.F12
+        Private Const PowerKey As Keys = Keys.F9
+        Private Const BatteryLowKey As Keys = Keys.F12
         Private Const WM_KEYDOWN As Integer = &H100
         Private Const WM_POWERBROADCAST As Integer = &H218
         Private Const PBT_APMRESUMESUSPEND As Integer = &H7

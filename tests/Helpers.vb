@@ -127,6 +127,7 @@ Public Class App
                 p.WaitForExit()
             End If
         Next
+        Directory.Delete(Dir, True)
     End Sub
 End Class
 

@@ -5,10 +5,10 @@ Public Class PrintTests
     Private Const Nyuka As String = "20261214,佐藤花子,D000123" & vbLf & "M,1,4901234567894,ボールペン黒,20,15" & vbLf & "M,2,4909876543210,ノートA5,10,10" & vbLf & "P,1,5,5" & vbLf & "P,1,10,15" & vbLf
 
     Private Shared Sub AssertInventorySlip(ByVal Text As String)
-        For Each Part As String In {"＊　棚　卸　入　力　＊", "日　付　2026/12/15", "担当者　山田太郎", "ﾛｹｰｼｮﾝ1 A-01", "ﾛｹｰｼｮﾝ2 棚3段", "入力件数　          2", "合計金額　      1,860"}
+        For Each Part As String In {"＊　棚　卸　入　力　＊", "日　付　2026/12/15", "担当者　山田太郎", "ﾛｹｰｼｮﾝ1 A-01", "ﾛｹｰｼｮﾝ2 棚3段"}
             Assert.Contains(Part, Text)
         Next
-        For Each Item As String In {"4901234567894", "ボールペン黒", "             12         1,320", "4909876543210", "ノートA5", "              3           540"}
+        For Each Item As String In {"4901234567894", "ボールペン黒", "             12         1,320", "4909876543210", "ノートA5", "              3           540", "入力件数　          2", "合計金額　      1,860"}
             Assert.Equal(1, Count(Text, Item))
         Next
     End Sub
@@ -32,6 +32,8 @@ Public Class PrintTests
     Public Sub InventorySlipPrints(ByVal Model As Integer)
         Using App As New App("U_Printer_kisyu=" & Model)
             File.WriteAllText(DrariRix.Tana_File, Tana)
+            ' receipt data loaded before, its last index not a multiple of 10
+            DrariRix.Wk_P_Cnt = 3
             Dim Printer As String = App.StartPrinter(Model)
             App.Press(App.Form.Button_Tana)
             Assert.Empty(App.Boxes.Snapshot())
@@ -100,25 +102,20 @@ Public Class PrintTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' Model 0 inventory slip: each item and the totals print once whatever the item count, even
-    ''' with receipt data loaded (its Wk_P_Cnt not a multiple of 10), and no empty chunk is sent.
-    ''' </summary>
-    <Theory>
-    <InlineData(2)>
-    <InlineData(10)>
-    Public Sub InventorySlipOnModel0PrintsEachItemOnce(ByVal Items As Integer)
+    ''' <summary>Model 0 sends the inventory items in batches of ten: a full last batch, no empty chunk.</summary>
+    <Fact>
+    Public Sub InventorySlipOnModel0WithTenItems()
         Using App As New App()
-            File.WriteAllText(DrariRix.Tana_File, "20261215,山田太郎,A-01,棚3段" & vbLf & String.Concat(Enumerable.Range(1, Items).Select(Function(i) String.Format("CODE{0:00},NAME{0:00},{0},100", i) & vbLf)))
+            File.WriteAllText(DrariRix.Tana_File, "20261215,山田太郎,A-01,棚3段" & vbLf & String.Concat(Enumerable.Range(1, 10).Select(Function(i) String.Format("CODE{0:00},NAME{0:00},{0},100", i) & vbLf)))
             DrariRix.Wk_P_Cnt = 3
             Dim Printer As String = App.StartPrinter(0)
             App.Press(App.Form.Button_Tana)
             Dim Text As String = Received(Printer)
-            For i As Integer = 1 To Items
+            For i As Integer = 1 To 10
                 Assert.Equal(1, Count(Text, String.Format("CODE{0:00}", i)))
             Next
-            Assert.Equal(1, Count(Text, "入力件数"))
-            Assert.Equal(1, Count(Text, "合計金額"))
+            Assert.Equal(1, Count(Text, "入力件数　         10"))
+            Assert.Equal(1, Count(Text, "合計金額　      1,000"))
             Assert.DoesNotContain(vbNullChar & vbNullChar, Text)
         End Using
     End Sub

@@ -73,6 +73,7 @@ Public Class RxDataTests
         Device.Close()
         Socat.Kill()
         Boxes.Dispose()
+        Directory.Delete(Environment.CurrentDirectory, True)
     End Sub
 
 End Class

@@ -55,9 +55,6 @@ Public Class Form_Menu
     End Sub
 
     Private Sub Send_Activate(ByVal WParam As Integer)
-        If MsgWin Is Nothing Then
-            Exit Sub
-        End If
         Dim msg As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(MsgWin.Hwnd, MsgWindow.WM_ACTIVATE, New IntPtr(WParam), IntPtr.Zero)
         Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(msg)
     End Sub
