@@ -18,7 +18,7 @@ Namespace Global.Calib.BluetoothLibNet
         Private Shared Found As New List(Of BTDevice)
 
         ''' <summary>The folder where the running printer stand-ins announce themselves.</summary>
-        Public Shared Function AnnounceFolder() As String
+        Private Shared Function AnnounceFolder() As String
             Dim Dir As String = Environment.GetEnvironmentVariable("BT_STANDIN_DIR")
             If String.IsNullOrEmpty(Dir) Then
                 Dir = Path.Combine(Path.GetTempPath(), "bt-standin")
@@ -40,9 +40,10 @@ Namespace Global.Calib.BluetoothLibNet
 
         ''' <summary>The devices in range; none before BTInitialize.</summary>
         Public Shared Function BTInquiry() As BTDevice()
+            Dim Folder As String = AnnounceFolder()
             Found.Clear()
-            If Initialized AndAlso Directory.Exists(AnnounceFolder()) Then
-                For Each f As String In Directory.GetFiles(AnnounceFolder(), "*.txt")
+            If Initialized AndAlso Directory.Exists(Folder) Then
+                For Each f As String In Directory.GetFiles(Folder, "*.txt")
                     Dim Lines() As String = File.ReadAllLines(f)
                     If Lines.Length >= 3 AndAlso File.Exists(Lines(2)) Then
                         Found.Add(New BTDevice With {.Name = Lines(0), .Address = Lines(1), .Line = Lines(2)})

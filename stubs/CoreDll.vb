@@ -20,10 +20,13 @@ Module CoreDll
                 Do While TypeOf c Is ContainerControl AndAlso CType(c, ContainerControl).ActiveControl IsNot Nothing
                     c = CType(c, ContainerControl).ActiveControl
                 Loop
-                If c IsNot f AndAlso c.Focused Then
-                    Return c.Handle
-                ElseIf c IsNot f AndAlso Held Is Nothing Then
-                    Held = c
+                If c IsNot f Then
+                    If c.Focused Then
+                        Return c.Handle
+                    End If
+                    If Held Is Nothing Then
+                        Held = c
+                    End If
                 End If
             End If
         Next

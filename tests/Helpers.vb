@@ -79,18 +79,15 @@ Public Class App
         UiThread = New Thread(AddressOf DrariRix.Form_Menu.Main)
         UiThread.SetApartmentState(ApartmentState.STA)
         UiThread.Start()
-        Dim Until As Date = Now.AddSeconds(20)
-        Do While Form Is Nothing
-            Assert.True(Now < Until, "Form_Menu did not start")
-            Thread.Sleep(50)
-            Form = Application.OpenForms.OfType(Of DrariRix.Form_Menu).FirstOrDefault(Function(f) f.Visible AndAlso f.MsgWin IsNot Nothing)
-        Loop
+        Assert.True(WaitFor(Function()
+                                Form = Application.OpenForms.OfType(Of DrariRix.Form_Menu).FirstOrDefault(Function(f) f.Visible AndAlso f.MsgWin IsNot Nothing)
+                                Return Form IsNot Nothing
+                            End Function, 20), "Form_Menu did not start")
     End Sub
 
     ''' <summary>Starts a printer stand-in; its received bytes go to the file it returns.</summary>
     Public Function StartPrinter(ByVal Model As Integer, Optional ByVal Status As Integer = 0) As String
         Dim Received As String = Path.Combine(Dir, "printer" & Printers.Count & ".bin")
-        Dim Announced As Integer = If(Directory.Exists(Path.Combine(Dir, "bt")), Directory.GetFiles(Path.Combine(Dir, "bt"), "*.txt").Length, 0)
         Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" {1} {2} ""{3}""", Path.Combine(BinDir, "Printer.exe"), Model, Status, Received))
         Info.UseShellExecute = False
         Info.RedirectStandardOutput = True
@@ -141,5 +138,19 @@ Public Module Slip
 
     Public Function Count(ByVal Text As String, ByVal Part As String) As Integer
         Return (Text.Length - Text.Replace(Part, "").Length) \ Part.Length
+    End Function
+End Module
+
+Public Module Waiting
+    ''' <summary>True once the condition holds, False when the seconds run out first.</summary>
+    Public Function WaitFor(ByVal Condition As Func(Of Boolean), ByVal Seconds As Double) As Boolean
+        Dim Until As Date = Now.AddSeconds(Seconds)
+        Do Until Condition()
+            If Now > Until Then
+                Return False
+            End If
+            Thread.Sleep(50)
+        Loop
+        Return True
     End Function
 End Module

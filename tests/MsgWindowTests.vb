@@ -14,17 +14,6 @@ Public Class MsgWindowTests
                                                End Sub))
     End Sub
 
-    Private Shared Function WaitFor(ByVal Condition As Func(Of Boolean), ByVal Seconds As Double) As Boolean
-        Dim Until As Date = Now.AddSeconds(Seconds)
-        Do Until Condition()
-            If Now > Until Then
-                Return False
-            End If
-            Thread.Sleep(50)
-        Loop
-        Return True
-    End Function
-
     <Fact>
     Public Sub PowerKeyYesSavesTodayAndEnds()
         Using App As New App()

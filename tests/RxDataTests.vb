@@ -32,10 +32,7 @@ Public Class RxDataTests
         DrariRix.m_iPrinterStatus = -1
         Device.Write(Bytes, 0, Bytes.Length)
         Device.Flush()
-        Dim Until As Date = Now.AddSeconds(5)
-        Do While Port.BytesToRead < Bytes.Length AndAlso Now < Until
-            Thread.Sleep(10)
-        Loop
+        WaitFor(Function() Port.BytesToRead >= Bytes.Length, 5)
         DrariRix.RxData(Port, Nothing)
         Return Tuple.Create(DrariRix.m_iPrinterStatus, String.Join("|", Boxes.Snapshot().Skip(Before)))
     End Function
