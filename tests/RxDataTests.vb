@@ -63,6 +63,8 @@ Public Class RxDataTests
         ' a reply split over two events
         Assert.Equal(Tuple.Create(-1, ""), Reply(1, True, 6, 0, 2))
         Assert.Equal(Tuple.Create(0, ""), Reply(1, False, &H30, &H30, 0, &H30, 3))
+        ' bytes after a complete reply, in a later event, are dropped
+        Assert.Equal(Tuple.Create(0, ""), Reply(1, False, 6, 0))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

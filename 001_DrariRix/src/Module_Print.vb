@@ -272,13 +272,14 @@ Print_End:
             iStatus = -1
             If stSuccessFlg = True Then
                 For i = 0 To cnt - 1
-                    ' Stores until 8 bytes are held. Byte 0 is expected to be 06 (ACK) or 15
-                    ' (NAK); any other first byte gives status 2.
-                    m_Command0(m_iLength) = buf(i)
-                    m_iLength = m_iLength + 1
+                    ' Stores until 8 bytes are held; bytes beyond the eighth, in the same or later
+                    ' events, are dropped. Byte 0 is expected to be 06 (ACK) or 15 (NAK); any
+                    ' other first byte gives status 2.
                     If m_iLength >= 8 Then
                         Exit For
                     End If
+                    m_Command0(m_iLength) = buf(i)
+                    m_iLength = m_iLength + 1
                 Next
             Else
                 iStatus = 2
@@ -575,7 +576,8 @@ Print_End:
 
     ''' <summary>
     ''' Sends a 9-byte model-1 status query and polls until an 8-byte reply has been decoded. After
-    ''' 21 polls of 500 ms without that, it returns whatever RxData last stored.
+    ''' 21 polls of 500 ms without that, it returns whatever RxData last stored, -1 when nothing
+    ''' decodable arrived. A failed write returns -1.
     ''' </summary>
     Public Function GetStatus_SATO() As Integer
         Dim bRet As Boolean
@@ -587,6 +589,7 @@ Print_End:
         Dim yoMAX As Integer = 1024
         ReDim Rec(yoMAX - 1)
 
+        m_iPrinterStatus = -1
         For i = 0 To 7
             m_Command0(i) = 0
         Next
@@ -617,6 +620,7 @@ Print_End:
         bRet = Serial_Write(Data, inp)
         If bRet = False Then
             MsgBox_K("データ送出 NG")
+            GetStatus_SATO = -1
             Exit Function
         End If
 
@@ -676,8 +680,9 @@ Print_End:
 
     ''' <summary>
     ''' Sends ESC v and waits for the five-byte reply. It resets the status and the receive buffer
-    ''' first. It writes through Serial_Write and never Serial_WriteT, because Serial_WriteT calls
-    ''' this function before every write and would call itself again.
+    ''' first, and returns -1 when the write fails. It writes through Serial_Write and never
+    ''' Serial_WriteT, because Serial_WriteT calls this function before every write and would call
+    ''' itself again.
     ''' </summary>
     Public Function GetStatus_TEC() As Integer
         Dim bRet As Boolean
@@ -703,6 +708,7 @@ Print_End:
 
         bRet = Serial_Write(Data, 2)
         If bRet = False Then
+            GetStatus_TEC = -1
             Exit Function
         End If
 
