@@ -14,9 +14,7 @@ Public Class RxDataTests
         Directory.CreateDirectory(Dir)
         Environment.CurrentDirectory = Dir
         Socat = Process.Start("socat", String.Format("pty,raw,echo=0,link={0}/app pty,raw,echo=0,link={0}/dev", Dir))
-        Do Until File.Exists(Dir & "/app") AndAlso File.Exists(Dir & "/dev")
-            Thread.Sleep(20)
-        Loop
+        Assert.True(WaitFor(Function() File.Exists(Dir & "/app") AndAlso File.Exists(Dir & "/dev"), 10), "socat made no lines")
         Port = New SerialPort(Dir & "/app")
         Port.Open()
         Device = New FileStream(Dir & "/dev", FileMode.Open, FileAccess.ReadWrite)
