@@ -68,7 +68,6 @@ Module Module_Print
     Public Function Print_Out(ByVal Syori_Flg As Integer) As Boolean
 
         Dim bRet As Boolean
-        Dim lErrCode As Integer
         Print_Out = False
 
         ' Mous_Disp(1) is paired with a Mous_Disp(0) on every exit path: the init failure below
@@ -531,7 +530,6 @@ Print_End:
         Dim Data() As Byte
         Dim i As Integer
         Dim lErrCode As Long
-        Dim Mojiretsu As String
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
 
         ' Indexes 0 to 12 hold the 13 bytes passed to Serial_Write.
@@ -583,11 +581,7 @@ Print_End:
         Dim bRet As Boolean
         ' Only the first inp bytes are sent; the rest of the array is unused headroom.
         Dim Data(1024) As Byte
-        Dim Rec() As Byte
         Dim i As Integer
-        Dim lErrCode As Long
-        Dim yoMAX As Integer = 1024
-        ReDim Rec(yoMAX - 1)
 
         m_iPrinterStatus = -1
         For i = 0 To 7
@@ -643,7 +637,6 @@ Print_End:
     ''' before its write.
     ''' </summary>
     Public Function WaitStatus_SATO(ByVal i_length As Integer) As Integer
-        Dim lErrCode As Long
         Dim i As Integer
 
 
@@ -665,7 +658,6 @@ Print_End:
     ''' m_iLength exceed 5 for that model.
     ''' </summary>
     Public Function WaitStatus_TEC(ByVal i_length As Integer) As Integer
-        Dim lErrCode As Long
         Dim i As Integer
 
         For i = 0 To 20
@@ -688,7 +680,6 @@ Print_End:
         Dim bRet As Boolean
         Dim Data() As Byte
         Dim i As Integer
-        Dim lErrCode As Long
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
 
         m_iPrinterStatus = -1
@@ -735,7 +726,6 @@ Print_End:
         Dim i As Integer
         Dim lErrCode As Integer
         Dim Mojiretsu As String
-        Dim Max As Integer
         Dim Status_Retry_Cnt As Integer
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
         Dim j As Integer        ' 文字列から作ったbyte用
@@ -1026,13 +1016,9 @@ Print_End:
         Dim w As Integer
         Dim lErrCode As Integer
         Dim Mojiretsu As String
-        Dim Max As Integer
         Dim Status_Retry_Cnt As Integer
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
         Dim j As Integer        ' 文字列から作ったbyte用
-        Dim Wk_Su As Integer
-        Dim Z_Cnt As Integer
-        Dim Wk_meisai_CNT As Integer
 
         Status_Retry_Cnt = 0
         Inji_Send_Tec_NK = False
@@ -1270,7 +1256,6 @@ Print_End:
     ''' row of an item.
     ''' </summary>
     Private Sub Tec_NK_Meisai(ByVal S_cd As String, ByVal S_Nm As String, ByVal N_su As Integer, ByVal J_su As Integer, ByVal Y_Su As Integer)
-        Dim bRet As Boolean
         Dim Mojiretsu As String
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
         Dim Data() As Byte
@@ -1326,7 +1311,6 @@ Print_End:
         Dim Mojiretsu As String
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
         Dim j As Integer        ' 文字列から作ったbyte用
-        Dim Wk_Su As Integer
         Dim Inji_Length As Integer
 
         ReDim Data(1024)
@@ -2305,9 +2289,7 @@ Print_End:
         Dim Mojiretsu As String
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
         Dim j As Integer        ' 文字列から作ったbyte用
-        Dim Wk_Su As Integer
         Dim Inji_Length As Integer
-        Dim I_K As Integer
 
         ReDim Data(1024)
 
@@ -2933,9 +2915,7 @@ Print_End:
         Dim Mojiretsu As String
         Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
         Dim j As Integer        ' 文字列から作ったbyte用
-        Dim Wk_Su As Integer
         Dim Inji_Length As Integer
-        Dim I_K As Integer
 
         ReDim Data(1024)
 
