@@ -232,7 +232,7 @@ Print_End:
     ''' partial chunk stores -1 until the rest arrives.
     ''' </summary>
     Public Sub RxData(ByVal sender As Object, ByVal e As SerialDataReceivedEventArgs)
-        Dim sp As Global.System.IO.Ports.SerialPort = CType(sender, SerialPort)
+        Dim sp As SerialPort = CType(sender, SerialPort)
         Dim str As String = ""
         Dim i As Integer
         Dim buf(255) As Byte
@@ -254,9 +254,9 @@ Print_End:
                 ' the same form Serial_Write uses.
                 str = str & String.Format("{0:X2} ", buf(i))
             Next
-            Dim Folder As String = "PrinterLog.txt"
+            Dim Log_File As String = "PrinterLog.txt"
             ' Append new lines of text to the file
-            Using w As StreamWriter = File.AppendText(Folder)
+            Using w As StreamWriter = File.AppendText(Log_File)
                 Log("dev -> app", str, w)
             End Using
 
@@ -1266,8 +1266,8 @@ Print_End:
             Mojiretsu = S_cd
             ReDim Data(Enc.GetBytes(Mojiretsu).Length - 1)
             Data = Enc.GetBytes(Mojiretsu)
-            For TEMP = 1 To Data.Length
-                bs(B_Cnt) = Data(TEMP - 1)
+            For j = 1 To Data.Length
+                bs(B_Cnt) = Data(j - 1)
                 B_Cnt += 1
             Next
             bs(B_Cnt) = &HA
@@ -1275,8 +1275,8 @@ Print_End:
             Mojiretsu = S_Nm
             ReDim Data(Enc.GetBytes(Mojiretsu).Length - 1)
             Data = Enc.GetBytes(Mojiretsu)
-            For TEMP = 1 To Data.Length
-                bs(B_Cnt) = Data(TEMP - 1)
+            For j = 1 To Data.Length
+                bs(B_Cnt) = Data(j - 1)
                 B_Cnt += 1
             Next
             bs(B_Cnt) = &HA
@@ -1285,8 +1285,8 @@ Print_End:
         Mojiretsu = "     " & String.Format("{0,5:####0}", N_su) & "     " & String.Format("{0,5:####0}", J_su) & "     " & String.Format("{0,5:####0}", Y_Su)
         ReDim Data(Enc.GetBytes(Mojiretsu).Length - 1)
         Data = Enc.GetBytes(Mojiretsu)
-        For TEMP = 1 To Data.Length
-            bs(B_Cnt) = Data(TEMP - 1)
+        For j = 1 To Data.Length
+            bs(B_Cnt) = Data(j - 1)
             B_Cnt += 1
         Next
         bs(B_Cnt) = &HA
@@ -3140,7 +3140,7 @@ Print_End:
     ''' message and returns False.
     ''' </summary>
     Public Function Serial_Write(ByVal Data() As Byte, ByVal D_Len As Integer) As Boolean
-        Dim Folder As String
+        Dim Log_File As String
         Serial_Write = False
         Dim logmessage As String = ""
 
@@ -3155,9 +3155,9 @@ Print_End:
             Next
             ' このファイルが存在しない場合は、現在のディレクトリに 
             ' ファイルを作成します
-            Folder = "PrinterLog.txt"
+            Log_File = "PrinterLog.txt"
             ' このファイルに新規テキストを追加します
-            Using w As StreamWriter = File.AppendText(Folder)
+            Using w As StreamWriter = File.AppendText(Log_File)
                 ' Logging happens before the write, so the log also holds frames whose write then
                 ' failed.
                 Log("dev <- app", logmessage, w)
@@ -3180,7 +3180,7 @@ Print_End:
     Public Function Serial_WriteT(ByVal Data() As Byte, ByVal D_Len As Integer) As Boolean
         Dim lErrCode As Long
         Dim Status_Retry_Cnt As Integer
-        Dim Folder As String
+        Dim Log_File As String
 
         Serial_WriteT = False
         Status_Retry_Cnt = 0
@@ -3214,9 +3214,9 @@ Print_End:
             For i = 0 To D_Len - 1
                 logmessage = logmessage & String.Format("{0:X2} ", Data(i))
             Next
-            Folder = "PrinterLog.txt"
+            Log_File = "PrinterLog.txt"
             ' Append new lines of text to the file
-            Using w As StreamWriter = File.AppendText(Folder)
+            Using w As StreamWriter = File.AppendText(Log_File)
                 Log("dev <- app", logmessage, w)
             End Using
             Form_Menu.SerialPort1.Write(Data, 0, D_Len)
